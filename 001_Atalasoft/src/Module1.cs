@@ -14,46 +14,46 @@ using Atalasoft.Imaging.Memory;
 
 internal partial class Module1
 {
-    [DllImportAttribute("", CallingConvention = CallingConvention.ThisCall, EntryPoint = "", SetLastError = true), MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
+    [MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public unsafe static extern atalabw8* a(atalabw8* self, atalabw8* other);
     
-    [DllImportAttribute("", CallingConvention = CallingConvention.ThisCall, EntryPoint = "", SetLastError = true), MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
+    [MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public unsafe static extern void b(atalabw8* self);
     
-    [DllImportAttribute("", CallingConvention = CallingConvention.ThisCall, EntryPoint = "", SetLastError = true), MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
+    [MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public unsafe static extern sbyte* a(atalabw8* self);
     
-    [DllImportAttribute("", CallingConvention = CallingConvention.ThisCall, EntryPoint = "", SetLastError = true), MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
+    [MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public unsafe static extern atalabdr* a(atalabdr* self, atalabdr* other);
     
-    [DllImportAttribute("", CallingConvention = CallingConvention.ThisCall, EntryPoint = "", SetLastError = true), MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
+    [MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public unsafe static extern atalaahr* a(atalaahr* self, atalaahr* other);
     
-    [DllImportAttribute("", CallingConvention = CallingConvention.Cdecl, EntryPoint = "", SetLastError = true), MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
+    [MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public unsafe static extern void z(void* memory);
 
-    [DllImportAttribute("", CallingConvention = CallingConvention.Cdecl, EntryPoint = "", SetLastError = true), MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
+    [MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public unsafe static extern void y(void* memory);
 
-    [DllImportAttribute("", CallingConvention = CallingConvention.ThisCall, EntryPoint = "", SetLastError = true), MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
+    [MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public unsafe static extern atalabl3* a(atalabl3* self, atalabl3* other);
 
-    [DllImportAttribute("", CallingConvention = CallingConvention.ThisCall, EntryPoint = "", SetLastError = true), MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
+    [MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public unsafe static extern void b(atalabl3* self);
     
-    [DllImportAttribute("", CallingConvention = CallingConvention.ThisCall, EntryPoint = "", SetLastError = true), MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
+    [MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public unsafe static extern atalabw8* le(atalabw8* self);
 
-    [DllImportAttribute("", CallingConvention = CallingConvention.ThisCall, EntryPoint = "", SetLastError = true), MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
+    [MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public unsafe static extern atalabw8* a(atalabw8* self, sbyte character);
 
-    [DllImportAttribute("", CallingConvention = CallingConvention.Cdecl, EntryPoint = "", SetLastError = true), MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
+    [MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public unsafe static extern int j();
 
-    [DllImportAttribute("", CallingConvention = CallingConvention.Cdecl, EntryPoint = "", SetLastError = true), MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
+    [MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public unsafe static extern int x(void* handle);
 
-    [DllImportAttribute("", CallingConvention = CallingConvention.Cdecl, EntryPoint = "", SetLastError = true), MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
+    [MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public unsafe static extern int b(int value);
 
     [MethodImplAttribute(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
@@ -62,7 +62,7 @@ internal partial class Module1
     [MethodImplAttribute(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public unsafe static extern void v(void* handle);
 
-    [DllImportAttribute("", CallingConvention = CallingConvention.StdCall, EntryPoint = "", SetLastError = true), MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
+    [MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public unsafe static extern void a(void* handle, atalao2* data);
 
     [MethodImplAttribute(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
@@ -74,13 +74,13 @@ internal partial class Module1
     [MethodImplAttribute(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public unsafe static extern void t(void* handle);
 
-    [DllImportAttribute("", CallingConvention = CallingConvention.Cdecl, EntryPoint = "", SetLastError = true), MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
+    [MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public unsafe static extern void f(void* handle, int value);
 
     [MethodImplAttribute(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public unsafe static extern void* s(void* handle);
 
-    [DllImportAttribute("", CallingConvention = CallingConvention.Cdecl, EntryPoint = "", SetLastError = true), MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
+    [MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public unsafe static extern int a(void* handle, void* data, int value, void* context);
 
     [MethodImplAttribute(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
@@ -95,7 +95,7 @@ internal partial class Module1
     [MethodImplAttribute(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public unsafe static extern void q(void* handle);
 
-    [DllImportAttribute("", CallingConvention = CallingConvention.Cdecl, EntryPoint = "", SetLastError = true), MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
+    [MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public unsafe static extern int a(void* first, void* second);
 
     [MethodImplAttribute(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
@@ -113,7 +113,7 @@ internal partial class Module1
     [MethodImplAttribute(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public unsafe static extern uint i();
 
-    [DllImportAttribute("", CallingConvention = CallingConvention.Cdecl, EntryPoint = "", SetLastError = true), MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
+    [MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public unsafe static extern void* b(uint size);
 
     [MethodImplAttribute(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
@@ -134,16 +134,16 @@ internal partial class Module1
     [MethodImplAttribute(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public unsafe static extern uint a(void* handle, sbyte* text, void* buffer, uint size);
 
-    [DllImportAttribute("", CallingConvention = CallingConvention.Cdecl, EntryPoint = "", SetLastError = true), MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
+    [MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public unsafe static extern void* a(void* destination, void* source, uint size);
 
     [MethodImplAttribute(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public unsafe static extern int h();
 
-    [DllImportAttribute("", CallingConvention = CallingConvention.StdCall, EntryPoint = "", SetLastError = true), MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
+    [MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public unsafe static extern atalabym* a(sbyte* text);
 
-    [DllImportAttribute("", CallingConvention = CallingConvention.StdCall, EntryPoint = "", SetLastError = true), MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
+    [MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public unsafe static extern int a(int* target, int value);
 
     [MethodImplAttribute(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
@@ -152,34 +152,34 @@ internal partial class Module1
     [MethodImplAttribute(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public unsafe static extern void g();
 
-    [DllImportAttribute("", CallingConvention = CallingConvention.StdCall, EntryPoint = "", SetLastError = true), MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
+    [MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public unsafe static extern int a(int* target, int value, int comparand);
 
     [MethodImplAttribute(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public unsafe static extern void l(void* handle);
 
-    [DllImportAttribute("", CallingConvention = CallingConvention.ThisCall, EntryPoint = "", SetLastError = true), MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
+    [MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public unsafe static extern atalabw8* a(atalabw8* self, sbyte* text);
 
-    [DllImportAttribute("", CallingConvention = CallingConvention.Cdecl, EntryPoint = "", SetLastError = true), MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
+    [MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public unsafe static extern void* a(uint size);
     
-    [DllImportAttribute("", CallingConvention = CallingConvention.Cdecl, EntryPoint = "", SetLastError = true), MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
+    [MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public unsafe static extern void f();
 
-    [DllImportAttribute("", CallingConvention = CallingConvention.ThisCall, EntryPoint = "", SetLastError = true), MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
+    [MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public unsafe static extern atalabl3* a(atalabl3* self, sbyte** text);
 
-    [DllImportAttribute("", CallingConvention = CallingConvention.ThisCall, EntryPoint = "", SetLastError = true), MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
+    [MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public unsafe static extern atalabl3* a(atalabl3* self);
     
-    [DllImportAttribute("", CallingConvention = CallingConvention.StdCall, EntryPoint = "", SetLastError = true), MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
+    [MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public unsafe static extern int a(atalabox* handle);
 
-    [DllImportAttribute("", CallingConvention = CallingConvention.StdCall, EntryPoint = "", SetLastError = true), MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
+    [MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public unsafe static extern int a(atalabox* handle, int value);
 
-    [DllImportAttribute("", CallingConvention = CallingConvention.StdCall, EntryPoint = "", SetLastError = true), MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
+    [MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public unsafe static extern atalabox* a(sbyte* first, sbyte* second, sbyte* third, atalab0n* options);
 
     [MethodImplAttribute(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
@@ -266,37 +266,37 @@ internal partial class Module1
     [MethodImplAttribute(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public unsafe static extern void* e();
 
-    [DllImportAttribute("", CallingConvention = CallingConvention.Cdecl, EntryPoint = "", SetLastError = true), MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
+    [MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public unsafe static extern void a(int value);
 
     [MethodImplAttribute(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public unsafe static extern void d();
 
-    [DllImportAttribute("", CallingConvention = CallingConvention.StdCall, EntryPoint = "", SetLastError = true), MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
+    [MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public unsafe static extern void lf(uint value);
 
-    [DllImportAttribute("", CallingConvention = CallingConvention.Cdecl, EntryPoint = "", SetLastError = true), MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
+    [MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public extern static void a(string message, Exception exception);
 
-    [DllImportAttribute("", CallingConvention = CallingConvention.Cdecl, EntryPoint = "", SetLastError = true), MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
+    [MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public extern static void a(string message);
 
-    [DllImportAttribute("", CallingConvention = CallingConvention.Cdecl, EntryPoint = "", SetLastError = true), MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
+    [MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public extern static void c();
 
-    [DllImportAttribute("", CallingConvention = CallingConvention.Cdecl, EntryPoint = "", SetLastError = true), MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
+    [MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public extern static void a(Exception exception, Exception nestedException);
 
-    [DllImportAttribute("", CallingConvention = CallingConvention.Cdecl, EntryPoint = "", SetLastError = true), MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
+    [MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public extern static void a(EventHandler handler);
 
-    [DllImportAttribute("", CallingConvention = CallingConvention.Cdecl, EntryPoint = "", SetLastError = true), MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
+    [MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public extern static void b();
 
-    [DllImportAttribute("", CallingConvention = CallingConvention.Cdecl, EntryPoint = "", SetLastError = true), MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
+    [MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public unsafe static extern int a(atalabdk* handle);
 
-    [DllImportAttribute("", CallingConvention = CallingConvention.Cdecl, EntryPoint = "", SetLastError = true), MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
+    [MethodImplAttribute(MethodImplOptions.Unmanaged), SuppressUnmanagedCodeSecurity]
     public static extern void a();
     
     [FixedAddressValueType]

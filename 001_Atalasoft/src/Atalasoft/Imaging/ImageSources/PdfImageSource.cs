@@ -49,15 +49,15 @@ namespace Atalasoft.Imaging.ImageSources {
 		/// </summary>
 		protected override ImageSourceNode LowLevelAcquire(int index) {
 			ExtractedImageInfo[] extractedImages = null;
-			IxvedexImage bmp = null;
+			AtalaImage bmp = null;
 
-			IxvedexImage flipped = null;
+			AtalaImage flipped = null;
 
 			Page page = null;
 
 			ImageSourceNode frame;
 
-			IxvedexImage srcImg = null;
+			AtalaImage srcImg = null;
 
 			PageCollection pages = null;
 			Document pDoc = null;
@@ -155,7 +155,7 @@ namespace Atalasoft.Imaging.ImageSources {
 		/// <summary>
 		/// Flips srcImage in place and returns that same object.
 		/// </summary>
-		static IxvedexImage FlipImage(IxvedexImage srcImage, int flipMode) {
+		static AtalaImage FlipImage(AtalaImage srcImage, int flipMode) {
 			if((flipMode & FLIP_X_AXIS) != 0)
 				srcImage.Flip(FlipDirection.Vertical);
 			if((flipMode & FLIP_Y_AXIS) != 0)
@@ -163,8 +163,8 @@ namespace Atalasoft.Imaging.ImageSources {
 			return srcImage;
 		}
 
-		internal static IxvedexImage SetTransform(ExtractedImageInfo infoObj, IxvedexImage srcImage) {
-			IxvedexImage flippedImage;
+		internal static AtalaImage SetTransform(ExtractedImageInfo infoObj, AtalaImage srcImage) {
+			AtalaImage flippedImage;
 			int transformMode = GetImageTransform(infoObj);
 			if(transformMode != 0)
 				flippedImage = FlipImage(srcImage, transformMode);
