@@ -380,6 +380,26 @@ eTrap:
         Loop
     End Sub
 
+    ''' <summary>
+    ''' Pumps messages until DocumentCompleted has issued the print, giving up after the
+    ''' PauseForSeconds setting (at least 3 seconds, as Pause reads it). The argument is not used.
+    ''' </summary>
+    Private Sub WaitForHTMLReadyStateComplete(ByVal doc As Object)
+        Dim iSeconds As Integer = CInt(GetSetting(m_appTitle, m_section, "PauseForSeconds", CStr(0)))
+        If (iSeconds < 3) Then
+            iSeconds = 3
+        End If
+        Dim watch As Diagnostics.Stopwatch = Diagnostics.Stopwatch.StartNew()
+        Do While m_keepGoing
+            If watch.ElapsedMilliseconds >= iSeconds * 1000 Then
+                YSUtil_MsgBox("Gave up waiting for the page to print after " & iSeconds & " seconds", vbOKOnly, m_section & ".WaitForHTMLReadyStateComplete")
+                Exit Sub
+            End If
+            Threading.Thread.Sleep(250)
+            System.Windows.Forms.Application.DoEvents()
+        Loop
+    End Sub
+
 #End Region
 
 End Class

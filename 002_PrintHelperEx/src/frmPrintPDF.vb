@@ -447,6 +447,18 @@ ErrorHandler:
 ErrorHandler:
         YSUtil_MsgBox("Error " & Err.Number & " occurred at line " & iStep & ".  Reason: " & Err.Description, MsgBoxStyle.OkOnly, m_section & ".AdobeStartPrintingPDFs")
     End Function
+
+    ''' <summary>
+    ''' The print verb returns before the program has printed, so it gets time before the program
+    ''' that FindExecutable found (the path up to its NUL, named without ".exe") is closed.
+    ''' </summary>
+    Private Function AdobeFinishPrintingPDFs() As Boolean
+        If m_closeAcrobat Then
+            PauseFor(10)
+            ForceProcessTermination(System.IO.Path.GetFileNameWithoutExtension(Split(m_acroPath, vbNullChar)(0)))
+        End If
+        AdobeFinishPrintingPDFs = True
+    End Function
 #End Region
 
     ''' <summary>
