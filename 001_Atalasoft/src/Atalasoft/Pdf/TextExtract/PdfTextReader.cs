@@ -54,6 +54,39 @@ namespace Atalasoft.Pdf.TextExtract {
         private PdfTextReader() {
         }
 
+		/// <summary>
+		/// A reader over the pages from startPage to endPage (both included), standing on the first
+		/// character of startPage.
+		/// </summary>
+		internal static PdfTextReader Create(PdfTextDocument doc, int startPage, int endPage) {
+			PdfTextReader reader = new PdfTextReader();
+			reader.doc = doc;
+			reader.curPageIndex = startPage;
+			reader.endPage = endPage;
+			reader.page = doc.GetPage(startPage);
+			reader.lastCharIndex = reader.page.CharCount;
+			return reader;
+		}
+
+		public override unsafe int Read() {
+			char c;
+			return GrabNextChar(&c) ? c : -1;
+		}
+
+		/// <summary>
+		/// Reads one character and puts the position back; the pages stay loaded in the document.
+		/// </summary>
+		public override int Peek() {
+			PdfTextPage p = page;
+			int pageIndex = curPageIndex, charIndex = curCharIndex, lastIndex = lastCharIndex;
+			int c = Read();
+			page = p;
+			curPageIndex = pageIndex;
+			curCharIndex = charIndex;
+			lastCharIndex = lastIndex;
+			return c;
+		}
+
         public bool OutputLineEnd {
 			[return: MarshalAs(UnmanagedType.U1)]
 			get { return outputLineEnd; }
