@@ -17,8 +17,8 @@ namespace Atalasoft.Pdf.PdfNativeWrapper {
 		[DllImport(Lib)] internal static extern void FPDF_CloseDocument(void* document);
 		[DllImport(Lib)] static extern uint FPDF_GetLastError();
 		[DllImport(Lib)] internal static extern int FPDF_GetPageCount(void* document);
-		[DllImport(Lib)] internal static extern void* FPDF_LoadPage(void* document, int index);
-		[DllImport(Lib)] internal static extern void FPDF_ClosePage(void* page);
+		[DllImport(Lib)] static extern void* FPDF_LoadPage(void* document, int index);
+		[DllImport(Lib)] static extern void FPDF_ClosePage(void* page);
 		[DllImport(Lib)] static extern double FPDF_GetPageWidth(void* page);
 		[DllImport(Lib)] static extern double FPDF_GetPageHeight(void* page);
 

@@ -38,9 +38,7 @@ namespace Atalasoft.Pdf.TextExtract {
 			if(document == null)
 				throw new ObjectDisposedException(GetType().Name);
 			if(pages[index] == null) {
-				void* page;
-				lock(Native.Lock)
-					page = Native.FPDF_LoadPage(document, index);
+				void* page = Native.LoadPage(document, index);
 				pages[index] = new PdfTextPage(page, Native.TextPageLoad(page));
 			}
 			return pages[index];
@@ -64,8 +62,7 @@ namespace Atalasoft.Pdf.TextExtract {
 					continue;
 				page.Dispose();
 				Native.TextPageClose(page.TextPage);
-				lock(Native.Lock)
-					Native.FPDF_ClosePage(page.PdfPage);
+				Native.ClosePage(page.PdfPage);
 			}
 			Native.CloseDocument(document, data);
 			document = null;
