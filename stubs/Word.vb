@@ -1,6 +1,6 @@
 ' A plain stand-in for the part of Word's object model that frmPrintHTML calls. It opens no
-' document and prints nothing: Open only checks that the file exists, and PrintOut writes one
-' line to standard output with everything it was asked to do.
+' document and prints nothing: Open only checks that the file exists, PrintOut writes one line
+' to standard output with everything it was asked to do, and Quit writes "Word Quit".
 Namespace Microsoft.Office.Interop.Word
 
     Public Enum WdAlertLevel
@@ -14,8 +14,8 @@ Namespace Microsoft.Office.Interop.Word
         wdPrintRangeOfPages = 4
     End Enum
 
-    Public Enum WdStoryType
-        wdTextFrameStory = 5
+    Public Enum WdUnits
+        wdStory = 6
     End Enum
 
     Public Enum WdMovementType
@@ -33,6 +33,7 @@ Namespace Microsoft.Office.Interop.Word
         Public ReadOnly Documents As New Documents(Me)
 
         Public Sub Quit(Optional ByVal SaveChanges As Object = Nothing)
+            Console.WriteLine("Word Quit")
         End Sub
     End Class
 

@@ -1606,12 +1606,12 @@ internal partial class Module1
     [DebuggerStepThrough]
     internal unsafe static ValueType a(atalaaqg* self)
     {
-        // A zero field means no handle, and null is returned.
+        // A zero field means no handle, and null is returned; else the object the handle holds.
         uint handle = (uint)(*(int*)self);
         if (handle != 0u)
         {
             IntPtr pointer = new IntPtr(handle);
-            return (ValueType)GCHandle.FromIntPtr(pointer);
+            return (ValueType)GCHandle.FromIntPtr(pointer).Target;
         }
         return null;
     }

@@ -26,6 +26,9 @@ namespace Atalasoft.Tests {
 				Assert.Equal(-1, reader.Read());
 				Assert.Equal("Hello Worldsay hello againPage two", doc.GetTextReader(0, 1).ReadToEnd());
 			}
+			// Its second page holds only an image: reading moves onto it and ends there.
+			using(PdfTextDocument doc = new PdfTextDocument(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", "text-then-blank.pdf")))
+				Assert.Equal("Landscape page", doc.GetTextReader(0, 1).ReadToEnd());
 		}
 
 		[Fact]

@@ -24,7 +24,7 @@ Public Class CLog
 		If (result <> 0) Or forceIt Then
 			logFileName = "ElnetoSoftwareLog.txt"
 			appDataFolder = GetSetting(m_appTitle, "ElnetoSoftware", "AppDataFolder", Environ("APPDATA"))
-            logFilePathName = GetSetting(m_appTitle, "ElnetoSoftware", "LogFilePathName", appDataFolder)
+            logFilePathName = GetSetting(m_appTitle, "ElnetoSoftware", "LogFilePathName", appDataFolder & logFileName)
 
             'put date and time on message
             msgString = Now & vbTab & moduleName & vbTab & title & vbTab & message
@@ -52,6 +52,12 @@ Public Class CLog
 ' Every error is swallowed, so callers never learn a message was lost.
 SaveMessage_Err:
 		Err.Clear()
+		Resume SaveMessage_Release
+SaveMessage_Release:
+		' A failed write still closes the file and lets go of the lock.
+		On Error Resume Next
+		FNum.Close()
+		If Monitor.IsEntered(Me) Then Monitor.Exit(Me)
 	End Sub
 
 	'--------------------------------------------------------------------------------------------
@@ -68,7 +74,7 @@ SaveMessage_Err:
 		Truncate = False
 
 		logFileName = "ElnetoSoftwareLog.txt"
-		logFilePathName = GetSetting(GetAppTitle, m_section, "LogFilePathName", "C:\" & logFileName)
+		logFilePathName = GetSetting(GetAppTitle, "ElnetoSoftware", "LogFilePathName", GetSetting(GetAppTitle, "ElnetoSoftware", "AppDataFolder", Environ("APPDATA")) & logFileName)
 
 		freeFNum = FreeFile
 		If My.Computer.FileSystem.FileExists(logFilePathName) Then

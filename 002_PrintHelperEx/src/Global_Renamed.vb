@@ -205,6 +205,7 @@ Err_Main:
 errFetchPageSettings:
         YSUtil_MsgBox("Error occurred at line " & myLineNbr & ".  Reason: " & Err.Description, _
         MsgBoxStyle.OkCancel, m_section & ".FetchPageSettings")
+        If Not t Is Nothing Then t.Close()
     End Function
     '/////////////////////////////////////////////////////////////////////
 
@@ -313,6 +314,10 @@ errConvertPDFToTiff:
         ' The caller learns of failure through the "Error" value here; the function itself returns
         ' "" in that case.
         SaveSetting(myPrevAppTitle, m_section, "SavedTIFFilename", "Error")
+        ' What was opened before the error is let go, so neither file stays locked.
+        If Not myFileStream Is Nothing Then myFileStream.Close()
+        If Not myOutputStream Is Nothing Then myOutputStream.Close()
+        If Not myPDFDecoder Is Nothing Then myPDFDecoder.Dispose()
 
     End Function
 

@@ -138,7 +138,7 @@ Friend Class frmPrintHTML
                 ' Go to the start and insert a page break there, so the document content begins
                 ' after that break.
                 objDoc.ActiveWindow.Selection.HomeKey( _
-                    Unit:=WdStoryType.wdTextFrameStory, _
+                    Unit:=WdUnits.wdStory, _
                     Extend:=WdMovementType.wdMove)
 
                 objDoc.ActiveWindow.Selection.InsertBreak()
@@ -148,13 +148,13 @@ Friend Class frmPrintHTML
                 pageSetup = objDoc.PageSetup
 
                 ''
-                '' USE HUNDREDTHS ON PRINTERSETTINGS.MARGINS
+                '' PRINTERSETTINGS.MARGINS ARE IN HUNDREDTHS OF AN INCH, WORD'S IN POINTS (72 AN INCH)
                 '' 
 
-                pageSetup.BottomMargin = pageSettings.Margins.Bottom
-                pageSetup.TopMargin = pageSettings.Margins.Top
-                pageSetup.LeftMargin = pageSettings.Margins.Left
-                pageSetup.RightMargin = pageSettings.Margins.Right
+                pageSetup.BottomMargin = pageSettings.Margins.Bottom * 72 / 100
+                pageSetup.TopMargin = pageSettings.Margins.Top * 72 / 100
+                pageSetup.LeftMargin = pageSettings.Margins.Left * 72 / 100
+                pageSetup.RightMargin = pageSettings.Margins.Right * 72 / 100
 
                 ''
                 '' GRAB THE ORIENTATION
@@ -200,14 +200,16 @@ Friend Class frmPrintHTML
                 '' WITH NAMED PARAMETERS
                 ''
                 iLine = 20
-                ' Named arguments, so every option not listed here keeps Word's own default.
+                ' Named arguments, so every option not listed here keeps Word's own default. Not in
+                ' the background: the document is closed and Word quit right after, which would
+                ' cancel a job still spooling.
                 objDoc.PrintOut( _
-                   Background:=True, _
+                   Background:=False, _
                    Range:=enuPageRange, _
                    Copies:=iCopies, _
                    Pages:=strPageRange, _
                    Collate:=bCollateCopies, _
-                   ManualDuplexPrint:=duplex)
+                   ManualDuplexPrint:=(duplex = Drawing.Printing.Duplex.Horizontal Or duplex = Drawing.Printing.Duplex.Vertical))
 
                 iLine = 22
                 ' Success is set before Close. An error raised while closing still shows a
@@ -252,6 +254,12 @@ eTrap:
         ".  Reason: " & Err.Description, _
         vbOKCancel, _
         m_section & ".PrintHTMLW")
+        Resume eQuitWord
+eQuitWord:
+        ' Word was started here and is not visible: close what it opened and quit it.
+        On Error Resume Next
+        If Not objDoc Is Nothing Then objDoc.Close(SaveChanges:=False)
+        If Not objWord Is Nothing Then objWord.Quit(SaveChanges:=False)
 
     End Function
 #End Region
@@ -318,6 +326,8 @@ eTrap:
     Private Sub m_ie_DocumentCompleted(ByVal sender As Object, ByVal e As System.Windows.Forms.WebBrowserDocumentCompletedEventArgs) Handles m_ie.DocumentCompleted
         On Error GoTo eTrap
         WriteToLog("DocumentComplete", "URL: " & e.Url.ToString)
+        ' Each frame completes too; only the page itself, which completes last, is printed.
+        If Not e.Url.Equals(m_ie.Url) Then Exit Sub
 
         ''
         '' TELL IE TO PRINT IT --
@@ -372,7 +382,8 @@ eTrap:
             '' SNAP THE CURRENT CLOCK AGAIN AND GET THE DIFFERENCE
             ''
             lStop = GetTickCount
-            lCount = Math.Abs(lStop - lStart)
+            ' In Long, as the tick count wraps; its low 31 bits are the milliseconds gone by.
+            lCount = CInt((CLng(lStop) - lStart) And &H7FFFFFFF)
             ' The clock is checked about four times a second, so the wait can run up to 250 ms
             ' past the target.
             Sleep(250)

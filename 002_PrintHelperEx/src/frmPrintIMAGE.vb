@@ -68,6 +68,8 @@ Friend Class frmPrintIMAGE
         '' DO IT
         iLine = 8
         m_doc.Print()
+        m_doc.Dispose()
+        m_workspace.Dispose()
 
         WriteToLog("PrintImage", "Successfully printed " & imagefileName)
         StartPrintingImages = True
@@ -78,6 +80,8 @@ endover:
         YSUtil_MsgBox("Error " & Err.Number & " occurred.  Reason: " & Err.Description, _
         MsgBoxStyle.OkOnly, _
         m_section & ".StartPrintingPDFs")
+        If Not m_doc Is Nothing Then m_doc.Dispose()
+        If Not m_workspace Is Nothing Then m_workspace.Dispose()
     End Function
 #End Region
 

@@ -94,6 +94,7 @@ ErrorHandler:
 
         If m_printStyle = "BuiltIn" Then
             'do nothing here
+            FinishPrintingPDFs = True
         Else
             FinishPrintingPDFs = AdobeFinishPrintingPDFs()
         End If
@@ -210,7 +211,9 @@ ErrorHandler:
         'tried a number of things but could NOT figure out why a landscape bit map was too large to print. 
         'The fix was to use a driver that was setup for landscape printing. 
         YSUtil_MsgBox("Error occurred at line " & iStep & ". Reason: " & Err.Description, MsgBoxStyle.OkCancel, m_section & ".AtalasoftPrintPDF")
+        If Not dotImagePrintDoc Is Nothing Then dotImagePrintDoc.Dispose()
         dotImagePrintDoc = Nothing
+        If Not viewer Is Nothing Then viewer.Dispose()
         viewer = Nothing
     End Function
 
@@ -427,18 +430,19 @@ ErrorHandler:
 
         iStep = 2
 
-        'compute print options.  this formulates the parameters for printing
-        cmd = m_printOptions & Chr(34) & m_printerName & Chr(34)
+        'compute print options.  this formulates the parameters for printing: /t takes the file, then the printer
+        cmd = m_printOptions & Chr(34) & m_fileName & Chr(34) & " " & Chr(34) & m_printerName & Chr(34)
         WriteToLog("AdobeStartPrintingPDFs", "Cmd: " & cmd)
 
-        ' The print verb hands the file to the program associated with it. A show command of 0
-        ' asks for no window.
-        intResult = ShellExecute(0, "print", m_fileName, "", "", 0)
+        ' The program that FindExecutable found (the path up to its NUL) is started with these
+        ' parameters. A show command of 0 asks for no window.
+        intResult = ShellExecute(0, "open", Split(m_acroPath, vbNullChar)(0), cmd, "", 0)
 
         ' If an error occurred, report it to the user
         If intResult <= 32 Then
             strMsg = "Error occurred.  Reason: " & GetFileError(intResult) & vbCrLf & "Operating on file: " & m_fileName
             YSUtil_MsgBox(strMsg, MsgBoxStyle.OkOnly, m_section & ".PrintAttachments")
+            Exit Function
         End If
 
         AdobeStartPrintingPDFs = True

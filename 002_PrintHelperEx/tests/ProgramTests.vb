@@ -128,15 +128,16 @@ Public Class ProgramTests
     End Sub
 
     <Fact>
-    Public Sub WordPrintsWithTheSettingsRangeCopiesAndCollate()
+    Public Sub WordPrintsWithTheSettingsRangeCopiesCollateAndMarginsInPointsAndQuitsOnError()
         File.WriteAllText(m_dir & "mail.html", "<html><body>Hello</body></html>")
         Dim output As String = Run(Request("Word", m_dir & "mail.html"), "<Collate>true</Collate><Copies>2</Copies><FromPage>2</FromPage><PrintRange>SomePages</PrintRange><ToPage>3</ToPage>")
-        Assert.Contains("Word PrintOut: " & m_dir & "mail.html; printer PDF; Background True; Range wdPrintRangeOfPages; Pages 2-3; Copies 2; Collate True;", output)
+        Assert.Contains("Word PrintOut: " & m_dir & "mail.html; printer PDF; Background False; Range wdPrintRangeOfPages; Pages 2-3; Copies 2; Collate True; Duplex False; margins top 72 bottom 72 left 72 right 72;", output)
         Assert.Contains("Successfully printed " & m_dir & "mail.html", output)
 
         output = Run(Request("Word", m_dir & "gone.html"), "<Copies>1</Copies>")
         Assert.DoesNotContain("Word PrintOut", output)
         Assert.Contains("Sec.PrintHTMLW" & vbTab & "Error occurred at line & 10.", output)
+        Assert.Contains("Word Quit", output)
     End Sub
 
     <Fact>

@@ -55,14 +55,17 @@ Public Class RuleTests
     End Sub
 
     <Fact>
-    Public Sub TruncateDeletesTheLogPast2048000Bytes()
-        SaveSetting(App, App, "LogFilePathName", m_dir & "big.txt")
-        File.WriteAllBytes(m_dir & "big.txt", New Byte(2047999) {})
+    Public Sub TheLogIsInTheAppDataFolderByDefaultAndTruncateDeletesItPast2048000Bytes()
+        DeleteSetting(App, "ElnetoSoftware", "LogFilePathName")
+        Dim log As String = m_dir & "ElnetoSoftwareLog.txt"
+        PrintHelperEx.Global_Renamed.YSUtil_MsgBox("Logged", MsgBoxStyle.OkOnly, App)
+        Assert.Contains("Logged", File.ReadAllText(log))
+        File.WriteAllBytes(log, New Byte(2047999) {})
         Assert.True(New PrintHelperEx.CLog().Truncate())
-        Assert.True(File.Exists(m_dir & "big.txt"))
-        File.WriteAllBytes(m_dir & "big.txt", New Byte(2048000) {})
+        Assert.True(File.Exists(log))
+        File.WriteAllBytes(log, New Byte(2048000) {})
         Assert.True(New PrintHelperEx.CLog().Truncate())
-        Assert.False(File.Exists(m_dir & "big.txt"))
+        Assert.False(File.Exists(log))
     End Sub
 
 End Class

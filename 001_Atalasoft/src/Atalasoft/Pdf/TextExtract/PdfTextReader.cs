@@ -34,6 +34,8 @@ namespace Atalasoft.Pdf.TextExtract {
                         *c = (char)12;
 						return true;
                     }
+                    // The new page may hold no characters: check it again before reading.
+                    continue;
                 }
                 char chr = page.CharAt(curCharIndex++);
                 // When line ends are not wanted, CR and LF are skipped instead of returned, so
