@@ -154,6 +154,8 @@ Public Class ProgramTests
     Public Sub AdobeRouteLogsItsFailureAndEnds()
         Dim log As String = Run(Request("Acrobat", MakePdf("two.pdf", 612, 792, 2)), "<Copies>1</Copies>")
         Assert.Contains("Sec.AdobeInitializePrintingPDFs" & vbTab & "Error occurred at line 6.", log)
+        ' The command gives the file before the printer, whose name Initialize didn't get here.
+        Assert.Contains("Cmd: """ & m_dir & "two.pdf"" """"", log)
         Assert.Contains("Sec.AdobeStartPrintingPDFs", log)
         Assert.Contains("Finishing print job", log)
     End Sub
