@@ -59,17 +59,13 @@ namespace Atalasoft.Imaging.ImageSources {
 
 			AtalaImage srcImg = null;
 
-			PageCollection pages = null;
 			Document pDoc = null;
 			try {
-				Document nativeDoc;
 				if(this.password != null)
-					nativeDoc = new Document(pdfStream, this.password);
+					pDoc = new Document(pdfStream, this.password);
 				else
-					nativeDoc = new Document(pdfStream);
-				pDoc = nativeDoc;
-				pages = pDoc.Pages;
-				page = pages[index];
+					pDoc = new Document(pdfStream);
+				page = pDoc.Pages[index];
 				if(page.SingleImageOnly) {
 					extractedImages = page.ExtractImages();
 					// Only the first extracted image is used; a single-image page is assumed to
@@ -134,21 +130,14 @@ namespace Atalasoft.Imaging.ImageSources {
 		/// flags, 3.
 		/// </summary>
 		static int GetImageTransform(ExtractedImageInfo imgInfo) {
-			System.Drawing.Drawing2D.Matrix matrix = null;
-			float[] transform = null;
+			float[] transform = imgInfo.Transformation.Elements;
 			int result = 0;
-			matrix = imgInfo.Transformation;
-			transform = matrix.Elements;
-			float num, num2, num3;
-			num = transform[1];
-			num2 = transform[2];
+			float b = transform[1], c = transform[2];
 			// a non-zero b equal to -c is a rotation, not an axis flip
-			if (num != 0 && Equals(num, -num2, 0.001f))
+			if (b != 0 && Equals(b, -c, 0.001f))
 				return result;
-			num3 = transform[0];
-			result += (num3 < 0) ? FLIP_Y_AXIS : 0;
-			num3 = transform[3];
-			result += (num3 < 0) ? FLIP_X_AXIS : 0;
+			result += (transform[0] < 0) ? FLIP_Y_AXIS : 0;
+			result += (transform[3] < 0) ? FLIP_X_AXIS : 0;
 			return result;
 		}
 
@@ -164,13 +153,10 @@ namespace Atalasoft.Imaging.ImageSources {
 		}
 
 		internal static AtalaImage SetTransform(ExtractedImageInfo infoObj, AtalaImage srcImage) {
-			AtalaImage flippedImage;
 			int transformMode = GetImageTransform(infoObj);
 			if(transformMode != 0)
-				flippedImage = FlipImage(srcImage, transformMode);
-			else
-				flippedImage = srcImage;
-			return flippedImage;
+				return FlipImage(srcImage, transformMode);
+			return srcImage;
 		}
 	}
 }

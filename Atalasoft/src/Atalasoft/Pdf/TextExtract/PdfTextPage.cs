@@ -23,19 +23,15 @@ namespace Atalasoft.Pdf.TextExtract {
         /// </summary>
         public unsafe double Width {
             get {
-                double width;
                 void* context = PdfNativeWrapper.Native.GetContext();
-                width = PdfNativeWrapper.Native.PageGetWidth(context, pdfPage);
-                return width;
+                return PdfNativeWrapper.Native.PageGetWidth(context, pdfPage);
             }
         }
 
         public unsafe double Height {
             get {
-                double height;
                 void* context = PdfNativeWrapper.Native.GetContext();
-                height = PdfNativeWrapper.Native.PageGetHeight(context, pdfPage);
-                return height;
+                return PdfNativeWrapper.Native.PageGetHeight(context, pdfPage);
             }
         }
 
@@ -43,8 +39,7 @@ namespace Atalasoft.Pdf.TextExtract {
             get{
                 ThrowWhenDisposed();
 
-                int count = PdfNativeWrapper.Native.TextPageGetCharCount(textPage);
-                return count;
+                return PdfNativeWrapper.Native.TextPageGetCharCount(textPage);
             }
         }
 
@@ -57,9 +52,7 @@ namespace Atalasoft.Pdf.TextExtract {
             ThrowWhenBadIndex(index);
             // The native value is a uint; the cast keeps only the low 16 bits, so a code point
             // above 0xFFFF does not survive intact.
-            uint cc = PdfNativeWrapper.Native.TextPageGetCharValue(textPage, index);
-            char chr = (char)cc;
-            return chr;
+            return (char)PdfNativeWrapper.Native.TextPageGetCharValue(textPage, index);
         }
 
         /// <summary>
@@ -69,8 +62,7 @@ namespace Atalasoft.Pdf.TextExtract {
         public unsafe bool CharIsGenerated(int index) {
             ThrowWhenDisposed();
             ThrowWhenBadIndex(index);
-            bool isGenerated = (PdfNativeWrapper.Native.TextPageCharIsGenerated(textPage, index) != 0);
-            return isGenerated;
+            return PdfNativeWrapper.Native.TextPageCharIsGenerated(textPage, index) != 0;
         }
 
 		/// <summary>
@@ -79,23 +71,20 @@ namespace Atalasoft.Pdf.TextExtract {
 		/// </summary>
 		public unsafe int GetIndexFromPoint(PointF point, double xTolerance, double yTolerance) {
             ThrowWhenDisposed();
-			int index = PdfNativeWrapper.Native.TextPageGetCharIndexFromPoint(textPage, point.X, point.Y, xTolerance, yTolerance);
-            return index;
+			return PdfNativeWrapper.Native.TextPageGetCharIndexFromPoint(textPage, point.X, point.Y, xTolerance, yTolerance);
         }
 
         /// <summary>
         /// Uses the same tolerance on both axes.
         /// </summary>
         public int GetIndexFromPoint(PointF point, double tolerance) {
-            int index = GetIndexFromPoint(point, tolerance, tolerance);
-            return index;
+            return GetIndexFromPoint(point, tolerance, tolerance);
         }
 
         public unsafe double GetFontSize(int index) {
             ThrowWhenDisposed();
             ThrowWhenBadIndex(index);
-            double fontSize = PdfNativeWrapper.Native.TextPageGetFontSize(textPage, index);
-            return fontSize;
+            return PdfNativeWrapper.Native.TextPageGetFontSize(textPage, index);
         }
 
         public unsafe PdfTextFont GetFont(int index) {
@@ -105,9 +94,7 @@ namespace Atalasoft.Pdf.TextExtract {
             sbyte* name = PdfNativeWrapper.Native.FontGetName(fontPtr);
             int ascent = PdfNativeWrapper.Native.FontGetAscent(fontPtr);
             int descent = PdfNativeWrapper.Native.FontGetDescent(fontPtr);
-            PdfTextFont font = new PdfTextFont(new string(name), ascent, descent);
-
-            return font;
+            return new PdfTextFont(new string(name), ascent, descent);
         }
 
 
@@ -128,7 +115,7 @@ namespace Atalasoft.Pdf.TextExtract {
             uint textLen = (uint)(text.Length + 1);
             // Doubling is done only when it cannot exceed the uint range; otherwise the request
             // size saturates to uint.MaxValue.
-            uint utf16Size = (textLen <= (int.MaxValue)) ? (textLen * 2) : unchecked((uint)-1);
+            uint utf16Size = (textLen <= (int.MaxValue)) ? (textLen * 2) : uint.MaxValue;
             ushort* txtUTF16 = (ushort*)PdfNativeWrapper.Native.Alloc(utf16Size);
             // Copies UTF-16 units one by one, so surrogate pairs pass through unchanged.
             for (int i = 0; i < text.Length; i++) {
@@ -148,8 +135,7 @@ namespace Atalasoft.Pdf.TextExtract {
             var point3 = ConvertPdfUnitsToPixels(boxInPdfUnits.Point3, resolution);
             var point2 = ConvertPdfUnitsToPixels(boxInPdfUnits.Point2, resolution);
             var point1 = ConvertPdfUnitsToPixels(boxInPdfUnits.Point1, resolution);
-            var pixelsBox = new QuadrilateralF(point1, point2, point3, point4);
-            return pixelsBox;
+            return new QuadrilateralF(point1, point2, point3, point4);
         }
 
         public QuadrilateralF ConvertPixelsToPdfUnits(QuadrilateralF boxInPdfUnits, Dpi resolution) {

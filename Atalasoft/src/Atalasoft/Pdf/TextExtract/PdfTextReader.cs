@@ -15,7 +15,6 @@ namespace Atalasoft.Pdf.TextExtract {
 
         [return:MarshalAs(UnmanagedType.U1)]
 		private unsafe bool GrabNextChar(char* c) {
-            bool res = true;
             bool loop = true;
             while(loop) {
                 if(curCharIndex >= lastCharIndex) {
@@ -41,16 +40,16 @@ namespace Atalasoft.Pdf.TextExtract {
                 // When line ends are not wanted, CR and LF are skipped instead of returned, so
                 // words across lines join with no separator.
                 if(outputLineEnd == false) {                    
-                    if(chr == (char)'\r')
+                    if(chr == '\r')
                         continue;
-                    if(chr == (char)'\n')
+                    if(chr == '\n')
                         continue;
                 }
                 *c = chr;
                 loop = false;
             }
 
-            return res;
+            return true;
         }
 
         private PdfTextReader() {
