@@ -2,7 +2,7 @@ Imports System.IO
 Imports Gnostice.PDFOne
 
 Partial Module Global_Renamed
-    Private Const SW_HIDE As Short = 0
+    Friend Const SW_HIDE As Short = 0
     Private Const WM_CLOSE As Integer = &H10
     Private Declare Function FindWindow Lib "user32" Alias "FindWindowA" (ByVal lpClassName As String, ByVal lpWindowName As String) As Integer
     Private Declare Function ShowWindow Lib "user32" (ByVal hWnd As Integer, ByVal nCmdShow As Integer) As Integer
@@ -15,10 +15,7 @@ Partial Module Global_Renamed
 
     Public Function FinishPrinting(ByVal myFrmPrintPDF As frmPrintPDF) As Boolean
 
-        Dim myReturnValue As Boolean
-        myReturnValue = myFrmPrintPDF.FinishPrintingPDFs()
-
-        FinishPrinting = myReturnValue
+        FinishPrinting = myFrmPrintPDF.FinishPrintingPDFs()
 
     End Function
 
@@ -173,12 +170,10 @@ Err_Main:
     '/////////////////////////////////////////////////////////////////////
     Public Function FetchPageSettings() As System.Drawing.Printing.PageSettings
         On Error GoTo errFetchPageSettings
-        Dim myRetVal As System.Drawing.Printing.PageSettings
         Dim myLineNbr As Integer
 
         ' These numbers are only markers reported in the error message.
         myLineNbr = 2
-        myRetVal = Nothing
 
         myLineNbr = 4
         Dim myDefaultPageSetting As New System.Drawing.Printing.PageSettings
@@ -197,9 +192,7 @@ Err_Main:
             t.Close()
         End If
 
-        myRetVal = myDefaultPageSetting
-
-        FetchPageSettings = myRetVal
+        FetchPageSettings = myDefaultPageSetting
 
         Exit Function
 errFetchPageSettings:
@@ -211,11 +204,9 @@ errFetchPageSettings:
 
     Public Function FetchPrinterSettings() As System.Drawing.Printing.PrinterSettings
         On Error GoTo errFetchPrinterSettings
-        Dim myRetVal As System.Drawing.Printing.PrinterSettings
         Dim myLineNbr As Integer
 
         myLineNbr = 2
-        myRetVal = Nothing
 
         Dim myPageSettings As System.Drawing.Printing.PageSettings
         Dim myPrinterSettings As System.Drawing.Printing.PrinterSettings = Nothing
@@ -236,9 +227,7 @@ errFetchPageSettings:
             myPrinterSettings.Copies = CShort(CInt(GetSetting(m_appTitle, m_section, "NumberOfCopies", CStr(1))))
         End If
 
-        myRetVal = myPrinterSettings
-
-        FetchPrinterSettings = myRetVal
+        FetchPrinterSettings = myPrinterSettings
 
         Exit Function
 errFetchPrinterSettings:

@@ -20,11 +20,10 @@ Friend Class frmPrintIMAGE
         Dim iLine As Integer
         Dim pageSettings As System.Drawing.Printing.PageSettings
         Dim objPrinterSettings As System.Drawing.Printing.PrinterSettings
-        Dim m_bFitImage As Boolean
-        Dim m_bCenterImage As Boolean
-        Dim m_doc As ImagePrintDocument
-        Dim m_workspace As WorkspaceViewer
-        Dim m_controller As System.Drawing.Printing.StandardPrintController
+        Dim bFitImage As Boolean
+        Dim bCenterImage As Boolean
+        Dim imgPrintDoc As ImagePrintDocument
+        Dim workspace As WorkspaceViewer
 
         iLine = 2
         StartPrintingImages = False
@@ -37,39 +36,38 @@ Friend Class frmPrintIMAGE
         strProfile = GetSetting("ElnetoSoftware", "ElnetoSoftware", "CurrentProfile", "ElnetoSoftware - Outlook")
         ' These options are read from the current profile's settings. Both default to True when no
         ' value is stored.
-        m_bFitImage = CBool(GetSetting(strProfile, m_section, "FitToResize", True))
-        m_bCenterImage = CBool(GetSetting(strProfile, m_section, "CenterPage", True))
+        bFitImage = CBool(GetSetting(strProfile, m_section, "FitToResize", True))
+        bCenterImage = CBool(GetSetting(strProfile, m_section, "CenterPage", True))
 
         iLine = 6
-        m_workspace = New WorkspaceViewer()
+        workspace = New WorkspaceViewer()
         ' The image file is loaded into the viewer, and the print document is built from the
         ' images it holds.
-        m_workspace.Open(imagefileName)
+        workspace.Open(imagefileName)
 
-        m_doc = New ImagePrintDocument(m_workspace.Images)
+        imgPrintDoc = New ImagePrintDocument(workspace.Images)
         ' StandardPrintController prints without the status dialog that PrintDocument shows by
         ' default, so no window appears.
-        m_controller = New System.Drawing.Printing.StandardPrintController()
-        m_doc.PrintController = m_controller
+        imgPrintDoc.PrintController = New System.Drawing.Printing.StandardPrintController()
 
         '' PRINT OPTIONS
-        m_doc.Center = m_bCenterImage
-        If (m_bFitImage = True) Then
+        imgPrintDoc.Center = bCenterImage
+        If (bFitImage = True) Then
             ' Fit keeps the image's proportions. Stretch fills the printable area.
-            m_doc.ScaleMode = PrintScaleMode.Fit
+            imgPrintDoc.ScaleMode = PrintScaleMode.Fit
         Else
-            m_doc.ScaleMode = PrintScaleMode.Stretch
+            imgPrintDoc.ScaleMode = PrintScaleMode.Stretch
         End If
         ' Both settings must be in place before Print is called, or the document's defaults are
         ' used.
-        m_doc.DefaultPageSettings = pageSettings
-        m_doc.PrinterSettings = objPrinterSettings
+        imgPrintDoc.DefaultPageSettings = pageSettings
+        imgPrintDoc.PrinterSettings = objPrinterSettings
 
         '' DO IT
         iLine = 8
-        m_doc.Print()
-        m_doc.Dispose()
-        m_workspace.Dispose()
+        imgPrintDoc.Print()
+        imgPrintDoc.Dispose()
+        workspace.Dispose()
 
         WriteToLog("PrintImage", "Successfully printed " & imagefileName)
         StartPrintingImages = True
@@ -80,8 +78,8 @@ endover:
         YSUtil_MsgBox("Error " & Err.Number & " occurred.  Reason: " & Err.Description, _
         MsgBoxStyle.OkOnly, _
         m_section & ".StartPrintingPDFs")
-        If Not m_doc Is Nothing Then m_doc.Dispose()
-        If Not m_workspace Is Nothing Then m_workspace.Dispose()
+        If Not imgPrintDoc Is Nothing Then imgPrintDoc.Dispose()
+        If Not workspace Is Nothing Then workspace.Dispose()
     End Function
 #End Region
 

@@ -132,20 +132,17 @@ ErrorHandler:
 
         On Error GoTo ErrorHandler
 
-        Dim bRetVal As Boolean
         Dim atalaImg As AtalaImage
         Dim dotImagePrintDoc As Atalasoft.Imaging.WinControls.ImagePrintDocument
 
         Dim pgSettings As PageSettings
         Dim prSettings As PrinterSettings
         Dim imgSize As Size
-        Dim printController As PrintController
         Dim viewer As Atalasoft.Imaging.WinControls.WorkspaceViewer
 
         ' iStep is reported as "line" in the error message to show which stage failed: 4 is load,
         ' 6 is setup, 8 is print and 10 is cleanup.
         iStep = 2
-        bRetVal = False
 
         iStep = 4
         ' The PDF decoder has to be registered before viewer.Open, or the PDF cannot be read as
@@ -159,8 +156,7 @@ ErrorHandler:
 
         ' Every image loaded into the viewer goes into one print job.
         dotImagePrintDoc = New Atalasoft.Imaging.WinControls.ImagePrintDocument(viewer.Images)
-        printController = New System.Drawing.Printing.StandardPrintController
-        dotImagePrintDoc.PrintController = printController
+        dotImagePrintDoc.PrintController = New System.Drawing.Printing.StandardPrintController
         dotImagePrintDoc.Center = True
 
         'set up the document name in the Spooler to be "section: file name"
@@ -201,9 +197,7 @@ ErrorHandler:
 
         WriteToLog("AtalasoftPrintPDF", "Successfully submitted PDF print job")
 
-        bRetVal = True
-
-        AtalasoftPrintPDF = bRetVal
+        AtalasoftPrintPDF = True
         Exit Function
 
 ErrorHandler:
@@ -435,8 +429,8 @@ ErrorHandler:
         WriteToLog("AdobeStartPrintingPDFs", "Cmd: " & cmd)
 
         ' The program that FindExecutable found (the path up to its NUL) is started with these
-        ' parameters. A show command of 0 asks for no window.
-        intResult = ShellExecute(0, "open", Split(m_acroPath, vbNullChar)(0), cmd, "", 0)
+        ' parameters, and no window.
+        intResult = ShellExecute(0, "open", Split(m_acroPath, vbNullChar)(0), cmd, "", SW_HIDE)
 
         ' If an error occurred, report it to the user
         If intResult <= 32 Then
