@@ -336,14 +336,12 @@ internal partial class Module1
     {
         // The string member lives 12 bytes into the object, and the native accessor returns its
         // character pointer.
-        sbyte* text = a((atalabw8*)((nint)self + 12));
-        return text;
+        return a((atalabw8*)((nint)self + 12));
     }
     
     internal unsafe static sbyte* kz(atalab2b* self)
     {
-        sbyte* text = a((atalabw8*)((nint)self + 12));
-        return text;
+        return a((atalabw8*)((nint)self + 12));
     }
 
     /// <summary>
@@ -358,30 +356,22 @@ internal partial class Module1
     
     internal static RectangleF a(Rectangle rectangle)
     {
-        RectangleF result;
-        RectangleF converted = new RectangleF((float)rectangle.X, (float)rectangle.Y, (float)rectangle.Width, (float)rectangle.Height);
-        result = converted;
-        return result;
+        return new RectangleF(rectangle.X, rectangle.Y, rectangle.Width, rectangle.Height);
     }
 
     internal static SizeF a(Size size)
     {
-        SizeF result;
-        SizeF converted = new SizeF((float)size.Width, (float)size.Height);
-        result = converted;
-        return result;
+        return new SizeF(size.Width, size.Height);
     }
 
     internal static int b(float value)
     {
-        int rounded = (int)Math.Round((double)value);
-        return rounded;
+        return (int)Math.Round(value);
     }
 
     internal static int a(float value)
     {
-        int ceiling = (int)Math.Ceiling((double)value);
-        return ceiling;
+        return (int)Math.Ceiling(value);
     }
 
     internal unsafe static atalabpm* d(atalabpm* self)
@@ -400,14 +390,12 @@ internal partial class Module1
     
     internal unsafe static double h(atalabpm* self, void* page)
     {
-        double width = o(page);
-        return width;
+        return o(page);
     }
 
     internal unsafe static double g(atalabpm* self, void* page)
     {
-        double height = r(page);
-        return height;
+        return r(page);
     }
 
     internal unsafe static void f(atalabpm* self, void* document)
@@ -432,16 +420,14 @@ internal partial class Module1
     /// </summary>
     internal static int b(double points, int resolution)
     {
-        int pixels = (int)a(points, resolution);
-        return pixels;
+        return (int)a(points, resolution);
     }
 
     internal static float a(double points, int resolution)
     {
         // PDF user space uses 72 points per inch, so pixels = points / 72 * dpi. For example, a
         // 612-point width at 300 dpi gives 2550, and 595.28 points at 96 dpi gives about 793.7.
-        float pixels = (float)(points / 72d * ((double)resolution));
-        return pixels;
+        return (float)(points / 72d * resolution);
     }
 
     /// <summary>
@@ -510,48 +496,39 @@ internal partial class Module1
 
     internal unsafe static AtalaImage a(atalabpm* self, void* document, int pageIndex, SmoothingMode smoothing, int resolution, Rectangle region, int flags)
     {
-        AtalaImage result;
         RectangleF bounds = a(region);
-        result = a(self, document, pageIndex, smoothing, resolution, bounds, flags);
-        return result;
+        return a(self, document, pageIndex, smoothing, resolution, bounds, flags);
     }
 
     internal unsafe static AtalaImage a(atalabpm* self, void* document, int pageIndex, SmoothingMode smoothing, int resolution, Rectangle region, Size size, int flags)
     {
-        AtalaImage result;
         RectangleF bounds;
         SizeF targetSize = a(size);
         bounds = a(region);
-        result = a(self, document, pageIndex, smoothing, resolution, bounds, targetSize, flags);
-        return result;
+        return a(self, document, pageIndex, smoothing, resolution, bounds, targetSize, flags);
     }
     
     internal unsafe static AtalaImage a(atalabpm* self, void* page, SmoothingMode smoothing, int resolution, Rectangle region, int flags)
     {
-        AtalaImage result = a(self, page, smoothing, resolution, a(region), flags);
-        return result;
+        return a(self, page, smoothing, resolution, a(region), flags);
     }
 
     internal unsafe static AtalaImage a(atalabpm* self, void* page, SmoothingMode smoothing, int resolution, Rectangle region, Size size, int flags)
     {
-        AtalaImage result;
         RectangleF bounds;
         SizeF targetSize = a(size);
         bounds = a(region);
-        result = a(self, page, smoothing, resolution, bounds, targetSize, flags);
-        return result;
+        return a(self, page, smoothing, resolution, bounds, targetSize, flags);
     }
 
     internal unsafe static AtalaImage a(atalabpm* self, void* document, int pageIndex, SmoothingMode smoothing, int resolution, RectangleF region, int flags)
     {
-        AtalaImage result;
         SizeF targetSize;
         // The target size is the region size truncated to whole units. For example, a 100.7 x 50.2
         // region renders to a 100 x 50 target.
         Size size = new Size((int)((double)region.Width), (int)((double)region.Height));
         targetSize = (SizeF)size;
-        result = a(self, document, pageIndex, smoothing, resolution, region, targetSize, flags);
-        return result;
+        return a(self, document, pageIndex, smoothing, resolution, region, targetSize, flags);
     }
 
     internal unsafe static AtalaImage a(atalabpm* self, void* document, int pageIndex, SmoothingMode smoothing, int resolution, RectangleF region, SizeF size, int flags)
@@ -583,12 +560,10 @@ internal partial class Module1
     
     internal unsafe static AtalaImage a(atalabpm* self, void* page, SmoothingMode smoothing, int resolution, RectangleF region, int flags)
     {
-        AtalaImage result;
         SizeF targetSize;
         Size size = new Size((int)((double)region.Width), (int)((double)region.Height));
         targetSize = (SizeF)size;
-        result = a(self, page, smoothing, resolution, region, targetSize, flags);
-        return result;
+        return a(self, page, smoothing, resolution, region, targetSize, flags);
     }
 
     /// <summary>
@@ -636,38 +611,29 @@ internal partial class Module1
         {
             adjustedY = (float)((double)adjustedY * (double)size.Height / ((double)regionHeight));
         }
-        SizeF result;
-        SizeF scaled = new SizeF(adjustedX, adjustedY);
-        result = scaled;
-        return result;
+        return new SizeF(adjustedX, adjustedY);
     }
 
     internal unsafe static AtalaImage a(atalabpm* self, void* page, int resolution, Rectangle region, int flags, [MarshalAs(UnmanagedType.U1)] bool withAlpha)
     {
-        AtalaImage result; 
         RectangleF bounds = a(region);
-        result = a(self, page, resolution, bounds, flags, withAlpha);
-        return result;
+        return a(self, page, resolution, bounds, flags, withAlpha);
     }
 
     internal unsafe static AtalaImage a(atalabpm* self, void* page, int resolution, Rectangle region, Size size, int flags, [MarshalAs(UnmanagedType.U1)] bool withAlpha)
     {
-        AtalaImage result;
         RectangleF bounds;
         SizeF targetSize = a(size);
         bounds = a(region);
-        result = a(self, page, resolution, bounds, targetSize, flags, withAlpha);
-        return result;
+        return a(self, page, resolution, bounds, targetSize, flags, withAlpha);
     }
 
     internal unsafe static AtalaImage a(atalabpm* self, void* page, int resolution, RectangleF region, int flags, [MarshalAs(UnmanagedType.U1)] bool withAlpha)
     {
-        AtalaImage result;
         // Unlike the document overloads, this one keeps the fractional region size as the target
         // without truncating it.
         SizeF targetSize = new SizeF(region.Width, region.Height);
-        result = a(self, page, resolution, region, targetSize, flags, withAlpha);
-        return result;
+        return a(self, page, resolution, region, targetSize, flags, withAlpha);
     }
 
     /// <summary>
@@ -677,7 +643,6 @@ internal partial class Module1
     internal unsafe static int a(atalabpm* self, void* page, [MarshalAs(UnmanagedType.U1)] bool withAlpha)
     {
         int mode = 2;
-        int result;
         int colorMode = w(page);
         if (withAlpha)
         {
@@ -690,8 +655,7 @@ internal partial class Module1
                 mode = 1;
             }
         }
-        result = mode;
-        return result;
+        return mode;
     }
     
     /// <summary>
@@ -728,8 +692,7 @@ internal partial class Module1
 
     internal unsafe static int d(atalabpm* self, void* handle)
     {
-        int value = n(handle);
-        return value;
+        return n(handle);
     }
 
     /// <summary>
@@ -904,18 +867,14 @@ internal partial class Module1
     
     internal unsafe static void* a(void** target, void* value, void* comparand)
     {
-        void* original;
         // Pointers are narrowed to 32-bit ints for the interlocked call, so this only holds where
         // pointers are 4 bytes. The return value is the previous contents of target.
-        original = (void*)a((int*)target, (int)value, (int)comparand);
-        return original;
+        return (void*)a((int*)target, (int)value, (int)comparand);
     }
     
     internal unsafe static void* a(void** target, void* value)
     {
-        void* original;
-        original = (void*)a((int*)target, (int)value);
-        return original;
+        return (void*)a((int*)target, (int)value);
     }
     
     internal unsafe static atalaafr* c(atalaafr* self)
@@ -971,20 +930,17 @@ internal partial class Module1
     
     internal unsafe static int c(atalaafr* self, void* handle)
     {
-        int value = n(handle);
-        return value;
+        return n(handle);
     }
     
     internal unsafe static double b(atalaafr* self, void* page)
     {
-        double width = o(page);
-        return width;
+        return o(page);
     }
     
     internal unsafe static double a(atalaafr* self, void* page)
     {
-        double height = r(page);
-        return height;
+        return r(page);
     }
     
     /// <summary>
@@ -998,8 +954,7 @@ internal partial class Module1
         {
             z(self);
         }
-        void* result = self;
-        return result;
+        return self;
     }
 
     internal unsafe static void b(atalaapk* self)
@@ -1023,8 +978,7 @@ internal partial class Module1
         {
             count = (*(int*)((nint)self + 8) - *(int*)((nint)self + 4)) >> 2;
         }
-        uint result = (uint)count;
-        return result;
+        return (uint)count;
     }
 
     internal unsafe static void** b(atalaapk* self, uint index)
@@ -1034,8 +988,7 @@ internal partial class Module1
         {
             f();
         }
-        void** element = (void**)((nint)(*(int*)((nint)self + 4)) + (int)(index * 4u));
-        return element;
+        return (void**)((nint)(*(int*)((nint)self + 4)) + (int)(index * 4u));
     }
     
     /// <summary>
@@ -1103,12 +1056,10 @@ internal partial class Module1
     
     internal unsafe static void** a(atalaapk* self, void** destination, uint count, void** value)
     {
-        void** end;
         a(destination, count, value, (atalagx*)self);
         // The returned pointer is one past the last slot filled, that is destination + count * 4
         // bytes.
-        end = (void**)((nint)destination + (int)(count * 4));
-        return end;
+        return (void**)((nint)destination + (int)(count * 4));
     }
     
     internal unsafe static void a(atalagx* self, void** memory, uint count)
@@ -1118,14 +1069,12 @@ internal partial class Module1
     
     internal unsafe static uint lb(atalaapk* self)
     {
-        uint maximum = lc((atalagx*)self);
-        return maximum;
+        return lc((atalagx*)self);
     }
     
     internal unsafe static void** a(atalagx* self, uint count)
     {
-        void** memory = a(count, 0);
-        return memory;
+        return a(count, 0);
     }
     
     internal unsafe static uint lc(atalagx* self)
@@ -1142,15 +1091,12 @@ internal partial class Module1
         {
             chosen = 1u;
         }
-        uint maximum = chosen;
-        return maximum;
+        return chosen;
     }
 
     internal unsafe static atalasw a(void*** first, void*** last)
     {
-        atalasw category, tag = new atalasw();
-        category = tag;
-        return category;
+        return new atalasw();
     }
     
     internal unsafe static void a(void** first, void** last, atalagx* allocator, atalasw category)
@@ -1165,16 +1111,13 @@ internal partial class Module1
 
     internal unsafe static atalabyb* a(atalabyb* self, void*** value)
     {
-        atalabyb* result = self;
-        return result;
+        return self;
     }
 
     internal unsafe static void** a(void*** iterator)
     {
-        void** pointer;
         atalaaur tag = new atalaaur();
-        pointer = a(iterator, tag);
-        return pointer;
+        return a(iterator, tag);
     }
 
     /// <summary>
@@ -1192,27 +1135,19 @@ internal partial class Module1
     
     internal unsafe static void** a(void*** iterator, atalaaur tag)
     {
-        void** pointer = (void**)(*(int*)iterator);
-        return pointer;
+        return (void**)(*(int*)iterator);
     }
 
     internal unsafe static int a(void* destination, uint destinationSize, byte* source, uint sourceSize)
     {
-        int result;
-        IntPtr destinationPointer;
-        IntPtr sourcePointer = new IntPtr(source);
-        destinationPointer = new IntPtr(destination);
-        result = atalaaq1.a(destinationPointer, (int)destinationSize, sourcePointer, (int)sourceSize);
-        return result;
+        return atalaaq1.a(new IntPtr(destination), (int)destinationSize, new IntPtr(source), (int)sourceSize);
     }
     
     internal static nint a(IntPtr pointer, int offset)
     {
         // The sum is truncated to 32 bits, so an address above 4 GB would wrap.
-        nint result, shifted; int address = (int)(pointer.ToInt64() + offset);
-        shifted = new IntPtr(address);
-        result = shifted;
-        return result;
+        int address = (int)(pointer.ToInt64() + offset);
+        return new IntPtr(address);
     }
     
     internal unsafe static atalabf6* a(atalabf6* self, ushort* text)
@@ -1229,44 +1164,26 @@ internal partial class Module1
     [return: MarshalAs(UnmanagedType.U1)]
     internal static bool aq()
     {
-        int result;
         // uint.MaxValue in gh is the "unset" value, so this reports whether gh has been assigned.
-        if (gh != uint.MaxValue)
-        {
-            result = 1;
-        }
-        else
-        {
-            result = 0;
-        }
-        return (byte)result != 0;
+        return gh != uint.MaxValue;
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     internal static bool ap()
     {
-        return (byte)((gh == 1u) ? 1 : 0) != 0;
+        return gh == 1u;
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     internal static bool ao()
     {
-        return (byte)((gh == 0u) ? 1 : 0) != 0;
+        return gh == 0u;
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     internal static bool an()
     {
-        int result;
-        if (f8 != uint.MaxValue)
-        {
-            result = 1;
-        }
-        else
-        {
-            result = 0;
-        }
-        return (byte)result != 0;
+        return f8 != uint.MaxValue;
     }
 
     /// <summary>
@@ -1324,18 +1241,9 @@ internal partial class Module1
     [return: MarshalAs(UnmanagedType.U1)]
     internal static bool aj()
     {
-        int result;
         // This is true either when al() holds and fj is still false, or when ak() holds, fl is
         // false and ge is 0.
-        if (al() && !fj || ak() && !fl && ge == 0)
-        {
-            result = 1;
-        }
-        else
-        {
-            result = 0;
-        }
-        return (byte)result != 0;
+        return al() && !fj || ak() && !fl && ge == 0;
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
