@@ -2,19 +2,13 @@ Partial Module Global_Renamed
 
     Public Function Initialize(ByVal myFrmPrintPDF As frmPrintPDF) As Boolean
 
-        Dim myReturnValue As Boolean
-        myReturnValue = myFrmPrintPDF.InitializePrintingPDFs(m_fileName)
-
-        Initialize = myReturnValue
+        Initialize = myFrmPrintPDF.InitializePrintingPDFs(m_fileName)
 
     End Function
 
     Public Function StartPrinting(ByVal myFrmPrintPDF As frmPrintPDF) As Boolean
 
-        Dim myReturnValue As Boolean
-        myReturnValue = myFrmPrintPDF.StartPrintingPDFs()
-
-        StartPrinting = myReturnValue
+        StartPrinting = myFrmPrintPDF.StartPrintingPDFs()
 
     End Function
 
